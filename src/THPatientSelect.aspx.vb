@@ -267,6 +267,8 @@ Public Class Theatre_THPatientSelect
             SearchListDiv.Style("Display") = "block"
         Catch ex As Exception
             dt.Dispose()
+            _genFun.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , " & "Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
+            _genFun.RunScript(Me, "ShowError('Error','Patient search failed')", False)
         End Try
     End Sub
 

@@ -62,6 +62,8 @@ Public Class PatientSelectTests
     Public Sub Search_Warnings()
         Assert.Contains("ShowError('Warning','Give atleast one criteria')", Search())
         Assert.Contains("ShowError('Warning','Invalid date format')", Search("txtSearchDOB", "31/31/1980"))
+        ' A search that fails, here on a page size too large for the grid, says so.
+        Assert.Contains("ShowError('Error','Patient search failed')", Search("txtSearchFullName", "ann", "hidHeight", "3000000000"))
 
         Dim html As String = Search("txtSearchFullName", "zzz")
         Assert.Contains("ShowError('Warning','No patient found in given criteria')", html)
