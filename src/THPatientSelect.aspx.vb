@@ -194,10 +194,9 @@ Public Class Theatre_THPatientSelect
             grdPatients.DataBind()
 
             If txtSearchPatientID.Value.Trim.Length > 0 Then
-                Dim objBo1 As New PatientBLL
                 ' The number is converted by the patient layer and also written back to the
                 ' browser box, so the user sees the form that was searched.
-                txtSearchPatientID.Value = objBo1.PatientNumberConvert(txtSearchPatientID.Value.Trim)
+                txtSearchPatientID.Value = objBo.PatientNumberConvert(txtSearchPatientID.Value.Trim)
                 RunScript("$('#txtSearchPatientID').val('" + HttpUtility.JavaScriptStringEncode(txtSearchPatientID.Value) + "')")
                 crt.Add("PtNo", "=", txtSearchPatientID.Value.Trim, "AND")
             End If
