@@ -71,11 +71,11 @@ Public Class Theatre_THPatientSelect
             Dim sPatientType As String = ""
             Dim sOrderStatus As String = ""
             Dim sVisitNO As String = ""
-            Dim objBloodDAL As BloodBankBLL = New BloodBankBLL()
+            Dim objBloodBLL As BloodBankBLL = New BloodBankBLL()
             Dim sNotAdmited As String
             ' A result of "N" means the patient is not admitted. Any other value is taken as the
             ' admission ID and used to look up the admit date and doctor.
-            sNotAdmited = objBloodDAL.ConfirmWhetherAdmitted(e.CommandArgument.ToString.Trim, "")
+            sNotAdmited = objBloodBLL.ConfirmWhetherAdmitted(e.CommandArgument.ToString.Trim, "")
             If sNotAdmited <> "N" Then
                 sAppID = sNotAdmited
                 dt = New InPatientBLL().GetInPatientInfo(sAppID)
@@ -100,9 +100,9 @@ Public Class Theatre_THPatientSelect
             If Len(Trim(Request("ptype"))) > 0 Then
                 'Medicine Request, only for IP patients
                 If Request("ptype") = "M" Then
-                    Dim iAppID As String = ""
-                    iAppID = New PAssessmentBLL().GetPatientIPNo(e.CommandArgument.ToString.Trim, Session("HoCode"))
-                    If iAppID.Trim.Length > 0 Then
+                    Dim sIPNo As String = ""
+                    sIPNo = New PAssessmentBLL().GetPatientIPNo(e.CommandArgument.ToString.Trim, Session("HoCode"))
+                    If sIPNo.Trim.Length > 0 Then
                         sPatientType = "M"
                     Else
                         _genFun.RunScript(Me, "ShowError('Warning','Cannot able to proceed medicine request for op patients');", False)
@@ -111,20 +111,20 @@ Public Class Theatre_THPatientSelect
                     'medicine request
 
                 ElseIf Request("ptype") = "P" Then 'Pharmacy
-                    Dim iAppID As String = ""
-                    iAppID = New PAssessmentBLL().GetPatientIPNo(e.CommandArgument.ToString.Trim, Session("HoCode"))
-                    If iAppID.Trim.Length > 0 Then
+                    Dim sIPNo As String = ""
+                    sIPNo = New PAssessmentBLL().GetPatientIPNo(e.CommandArgument.ToString.Trim, Session("HoCode"))
+                    If sIPNo.Trim.Length > 0 Then
                         sPatientType = "P"
                     Else
                         ' A pharmacy request for a patient with no IP number needs a visit dated
                         ' today. That visit supplies the visit number and order status "CA", and
                         ' its doctor replaces any doctor taken from the admission.
-                        Dim _table1 As DataTable = New PAssessmentBLL().GetPatientVisitNo(e.CommandArgument.ToString.Trim, Session("HoCode"), Date.Today)
-                        If _table1.Rows.Count > 0 Then
+                        Dim dtVisit As DataTable = New PAssessmentBLL().GetPatientVisitNo(e.CommandArgument.ToString.Trim, Session("HoCode"), Date.Today)
+                        If dtVisit.Rows.Count > 0 Then
                             sPatientType = "P"
                             sOrderStatus = "CA"
-                            sVisitNO = _table1.Rows(0)("vsc_slno").ToString
-                            sDocCode = _table1.Rows(0)("Do_code").ToString
+                            sVisitNO = dtVisit.Rows(0)("vsc_slno").ToString
+                            sDocCode = dtVisit.Rows(0)("Do_code").ToString
                         Else
                             _genFun.RunScript(Me, "ShowError('Warning','Visit not found for the patient today');", False)
                             Exit Sub
@@ -137,9 +137,9 @@ Public Class Theatre_THPatientSelect
                     sPatientType = "B"
 
                 ElseIf Request("ptype") = "RFND" Then
-                    Dim iAppID As String = ""
-                    iAppID = New PAssessmentBLL().GetPatientIPNo(e.CommandArgument.ToString.Trim, Session("HoCode"))
-                    If iAppID.Trim.Length > 0 Then
+                    Dim sIPNo As String = ""
+                    sIPNo = New PAssessmentBLL().GetPatientIPNo(e.CommandArgument.ToString.Trim, Session("HoCode"))
+                    If sIPNo.Trim.Length > 0 Then
                         sPatientType = "RFND"
                     Else
                         _genFun.RunScript(Me, "ShowError('Warning','Cannot able to proceed medicine refund for op patients');", False)
